@@ -86,7 +86,7 @@ Module Main
                 Console.WriteLine("Correct! You now have " & Database.MoneyList.Item(Level + 2) & Database.MoneyCurrency)
             Else
                 'The answer is incorrect.
-                GameEnd("Incorrect, I'm afraid! The answer was " & CurrentQuestion.AnswersSolution)
+                GameEnd("Incorrect, I'm afraid! The answer was " & CurrentQuestion.AnswersSolution, True)
                 Exit Sub
             End If
             Level += 1 'Increment the level.
@@ -104,7 +104,7 @@ Module Main
                 Case "1"
                     ToolDialog(currentQuestion)
                 Case "2"
-                    GameEnd("A wise choice. The answer was " & currentQuestion.AnswersSolution & ".", True)
+                    GameEnd("A wise choice. The answer was " & currentQuestion.AnswersSolution & ".")
                     bEnd = True
                     Return ""
                 Case Else
@@ -114,8 +114,8 @@ Module Main
     End Function
 
     Public Sub GameEnd(Optional ByVal Text As String = "Congratulations! You won!", Optional ByVal bLost As Boolean = False)
-        ' GetAnswer passes bLost as True only when the player gives up. The amount then drops to a
-        ' guaranteed one.
+        ' GameLoop passes bLost as True only on a wrong answer. The amount then drops to a
+        ' guaranteed one; giving up keeps what is held.
         Dim moneycount As Integer = Database.MoneyList.Item(Level + 1) 'Initialise variable moneycount with the (reached) money.
         If bLost Then
             'Was it a Guaranteed amount? Else bring the closest guaranteed amount there.
@@ -154,7 +154,7 @@ Module Main
     End Function
 
     Sub Main()
-        Database = New Database(System.Environment.CurrentDirectory & "\Data\Database.xml")
+        Database = New Database(System.Environment.CurrentDirectory & "/Data/Database.xml")
 
         Console.WriteLine("Welcome to Millionaire!")
         DoAction(2)

@@ -45,7 +45,7 @@ Public Class Tools
                 Dim [friend] As Collection = oQuestion.Tool(ToolID)
                 ToolUnavailable(ToolID) = True
 
-                Return IIf(ToolID = 1, "", "A friend says: ") & [friend](Convert.ToInt32(Random.NextDouble * ([friend].Count - 1) + 1))
+                Return IIf(ToolID = 1, "A friend says: ", "") & [friend](Convert.ToInt32(Random.NextDouble * ([friend].Count - 1) + 1))
         End Select
     End Function
 
