@@ -118,8 +118,9 @@ Module Main
         ' guaranteed one; giving up keeps what is held.
         Dim moneycount As Integer = Database.MoneyList.Item(Level + 1) 'Initialise variable moneycount with the (reached) money.
         If bLost Then
-            'Was it a Guaranteed amount? Else bring the closest guaranteed amount there.
-            moneycount = Database.MoneyGuaranteed.Item(FindClosest(Database.MoneyGuaranteed, moneycount))
+            'Was it a Guaranteed amount? Else bring the closest guaranteed amount there, or 0 below the first one.
+            Dim closest As Integer = FindClosest(Database.MoneyGuaranteed, moneycount)
+            moneycount = If(closest = 0, 0, Database.MoneyGuaranteed.Item(closest))
         End If
         Console.WriteLine(Text & " You got " & moneycount & Database.MoneyCurrency & ".")
         Console.WriteLine(Environment.NewLine)

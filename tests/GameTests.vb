@@ -68,6 +68,8 @@ Public Class GameTests
                         Play(GameDirectory, "Ann", "1", "A", "Y", "B", "Y", "D", "Y", "3"))
         Assert.Contains("A wise choice. The answer was C. You got 500$.",
                         Play(GameDirectory, "Ann", "1", "A", "Y", "B", "Y", "2", "3"))
+        Dim noneGuaranteedAtFirst = WriteDatabase(Sections.Select(Function(section) section.Replace("<guarenteed>0</guarenteed>", "")))
+        Assert.Contains("Incorrect, I'm afraid! The answer was A You got 0$.", Play(noneGuaranteedAtFirst, "Ann", "1", "D", "Y", "3"))
     End Sub
 
     <Fact>
