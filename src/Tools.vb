@@ -42,10 +42,10 @@ Public Class Tools
 
                 Return "Answer " & possibilities(1) & " and " & possibilities(2) & " is wrong."
             Case 1, 2 'Ask a Friend, Ask the Audience
-                Dim [friend] As Collection = oQuestion.Tool(ToolID)
+                Dim texts As Collection = oQuestion.Tool(ToolID)
                 ToolUnavailable(ToolID) = True
 
-                Return IIf(ToolID = 1, "A friend says: ", "") & [friend](Convert.ToInt32(Random.NextDouble * ([friend].Count - 1) + 1))
+                Return IIf(ToolID = 1, "A friend says: ", "") & texts(Convert.ToInt32(Random.NextDouble * (texts.Count - 1) + 1))
         End Select
     End Function
 
